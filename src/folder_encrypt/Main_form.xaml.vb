@@ -34,10 +34,10 @@ Partial Public Class Main_form
             folderDialog.ShowNewFolderButton = False
             ' 显示对话框
             folderDialog.ShowDialog()
-            ' FolderPath is overwritten on every click, even when the dialog is cancelled.
-            [Shared].AppState.FolderPath = [Shared].AppState.TransformPath(folderDialog.SelectedPath)
+            ' file_path is overwritten on every click, even when the dialog is cancelled.
+            [Shared].AppState.file_path = [Shared].AppState.NormalizePath(folderDialog.SelectedPath)
             ' 文件夹路径不为空，继续执行逻辑
-            If [Shared].AppState.FolderPath <> "" Then
+            If [Shared].AppState.file_path <> "" Then
                 Dim lockWindow As New lock_code()
                 lockWindow.Show()
             End If
@@ -47,6 +47,27 @@ Partial Public Class Main_form
     End Sub
     Private Sub Unlock_btn_Click(sender As Object, e As RoutedEventArgs) Handles Unlock_btn.Click
         UnlockSelectedFolder()
+    End Sub
+    ''' <summary>
+    ''' Opens unlock_code on the selected folder's lock file: its path followed by the suffix that
+    ''' lock_code picks for the recorded icon setting.
+    ''' </summary>
+    Private Sub UnlockSelectedFolder()
+        Dim item As DataItem = TryCast(ListView1.SelectedItem, DataItem)
+        If item Is Nothing Then
+            Exit Sub
+        End If
+        Dim suffix As String
+        If item.fold_icon = "0" Then
+            suffix = Resources2.StringTable.GetString(170)
+        ElseIf item.fold_icon = "25" Then
+            suffix = Resources2.StringTable.GetString(182)
+        Else
+            suffix = Resources2.StringTable.GetString(216) & item.fold_icon
+        End If
+        [Shared].AppState.FilePath = item.fold_path & suffix
+        Dim unlockWindow As New unlock_code()
+        unlockWindow.Show()
     End Sub
     Private Sub Reg_btn_Click(sender As Object, e As RoutedEventArgs) Handles Reg_btn.Click
         Dim regrom As New regrom_mem()

@@ -11,7 +11,7 @@ Public Class lock_code
         Dim lis As List(Of IconItem) = New List(Of IconItem)
         Dim temp As IconItem
         For i As Integer = 1 To 24
-            temp = New IconItem(CStr(AppState.app_path & StringTable.GetString(58) & i & StringTable.GetString(74)), i)
+            temp = New IconItem(CStr(AppState.AppDir & StringTable.GetString(58) & i & StringTable.GetString(74)), i)
             lis.Add(temp)
         Next
         ComboBox1.ItemsSource = lis
@@ -62,20 +62,20 @@ Public Class lock_code
             If Right(AppState.file_path, 1) = StringTable.GetString(228) Then
                 AppState.file_path = Strings.Left(AppState.file_path, Len(AppState.file_path) - 1)
             End If
-            Dim flolderName As String = AppState.GetFileKey(AppState.file_path)
+            Dim flolderName As String = AppState.NormalizePath(AppState.file_path)
             If simple_radio.IsChecked = True Then
                 Dim kk As String = Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & StringTable.GetString(234)
-                Dim newfloder As String = AppState.GetFolderPath(flolderName) & StringTable.GetString(228) & kk
+                Dim newfloder As String = AppState.GetParentPath(flolderName) & StringTable.GetString(228) & kk
                 Rename(flolderName, newfloder)
-                SetAttr(AppState.GetFolderPath(flolderName) & StringTable.GetString(228) & kk, FileAttribute.Hidden)
+                SetAttr(AppState.GetParentPath(flolderName) & StringTable.GetString(228) & kk, FileAttribute.Hidden)
                 util.writeFile(AppState.file_path & passwordstr, StringTable.GetString(316) & password_md5 & StringTable.GetString(342) & kk, False, False)
             Else
                 Me.Visibility = Visibility.Visible
                 Dim wait As New WaitForm
                 wait.Label1.Content = StringTable.GetString(348)
                 wait.Show()
-                Dim txt_location As String = AppState.GetFileKey(AppState.GetFolderPath(AppState.file_path)) & StringTable.GetString(404)
-                cmdStr = CStr(AppState.app_path & StringTable.GetString(420) & txt_location & StringTable.GetString(438) & pwd1.Password & StringTable.GetString(450) & flolderName & StringTable.GetString(458))
+                Dim txt_location As String = AppState.NormalizePath(AppState.GetParentPath(AppState.file_path)) & StringTable.GetString(404)
+                cmdStr = CStr(AppState.AppDir & StringTable.GetString(420) & txt_location & StringTable.GetString(438) & pwd1.Password & StringTable.GetString(450) & flolderName & StringTable.GetString(458))
                 util.runCmd(cmdStr)
                 wait.progress1.Value = 60
                 If My.Computer.FileSystem.FileExists(txt_location) Then
@@ -92,9 +92,9 @@ Public Class lock_code
             End If
             Try
                 Dim todate As String = Format(Date.Now, StringTable.GetString(534))
-                sqlStr = StringTable.GetString(576) & AppState.GetBaseName(AppState.file_path) & StringTable.GetString(706) & Trim(AppState.file_path) & StringTable.GetString(706) & CStr(icon_index) & StringTable.GetString(706) & todate & StringTable.GetString(716)
+                sqlStr = StringTable.GetString(576) & AppState.GetFileName(AppState.file_path) & StringTable.GetString(706) & Trim(AppState.file_path) & StringTable.GetString(706) & CStr(icon_index) & StringTable.GetString(706) & todate & StringTable.GetString(716)
                 Dim com As New OleDb.OleDbCommand
-                com.Connection = AppState.OleDbConnection_dll
+                com.Connection = AppState.OleDBConnectionObject
                 com.CommandText = sqlStr
                 com.ExecuteNonQuery()
             Catch
@@ -103,7 +103,7 @@ Public Class lock_code
             If Command() <> "" Then
                 End
             Else
-                CallByName(AppState.main_window, StringTable.GetString(724), CallType.Method)
+                CallByName(AppState.MainWindow, StringTable.GetString(724), CallType.Method)
             End If
 
 

@@ -14,17 +14,17 @@ Partial Public Class regrom_mem
     Private Sub Button_Click(d As Object, i As RoutedEventArgs) Handles reg_btn.Click
         Dim s As String = ""
         Dim t As Long
-        s = CStr(AppGlobals.AppSettings.ComputeCode(Text1.Text))
+        s = CStr([Shared].AppState.ComputeCode(Text1.Text))
 
         ' On a mismatch nothing is saved.
         If Text2.Text = s Then
-            SaveSetting(CStr(AppGlobals.AppSettings.AppName), ResourceHost.ResourceLookup.GetString(2584), ResourceHost.ResourceLookup.GetString(2610), ResourceHost.ResourceLookup.GetString(2620))
-            SaveSetting(CStr(AppGlobals.AppSettings.AppName), ResourceHost.ResourceLookup.GetString(2584), ResourceHost.ResourceLookup.GetString(2694), Text1.Text)
-            SaveSetting(CStr(AppGlobals.AppSettings.AppName), ResourceHost.ResourceLookup.GetString(2584), ResourceHost.ResourceLookup.GetString(2700), s)
+            SaveSetting(CStr([Shared].AppState.AppName), Resources2.StringTable.GetString(2584), Resources2.StringTable.GetString(2610), Resources2.StringTable.GetString(2620))
+            SaveSetting(CStr([Shared].AppState.AppName), Resources2.StringTable.GetString(2584), Resources2.StringTable.GetString(2694), Text1.Text)
+            SaveSetting(CStr([Shared].AppState.AppName), Resources2.StringTable.GetString(2584), Resources2.StringTable.GetString(2700), s)
             t = New Until().getCurrentUnixTime()
             ' check_reg writes this same key, so a later passing licence check overwrites the
             ' registration time.
-            SaveSetting(CStr(AppGlobals.AppSettings.AppName), ResourceHost.ResourceLookup.GetString(2584), ResourceHost.ResourceLookup.GetString(2706), CStr(t))
+            SaveSetting(CStr([Shared].AppState.AppName), Resources2.StringTable.GetString(2584), Resources2.StringTable.GetString(2706), CStr(t))
             MsgBox("注册成功")
             ' End ends the whole process right after closing, so every setting must be saved
             ' before this point.
@@ -42,7 +42,7 @@ Partial Public Class regrom_mem
             Return False
         Else
             t = New Until().getCurrentUnixTime()
-            SaveSetting(CStr(AppGlobals.AppSettings.AppName), ResourceHost.ResourceLookup.GetString(2584), ResourceHost.ResourceLookup.GetString(2706), CStr(t))
+            SaveSetting(CStr([Shared].AppState.AppName), Resources2.StringTable.GetString(2584), Resources2.StringTable.GetString(2706), CStr(t))
             Return True
         End If
     End Function

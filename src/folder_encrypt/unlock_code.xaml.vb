@@ -71,7 +71,7 @@ Public Class unlock_code
                 '删除密码缓存
                 Dim sql_cmd As String = "DELETE FROM folder_pwd WHERE id=?"
                 Dim cmd As OleDbCommand = New OleDbCommand
-                cmd.Connection = [Shared].AppState.Connection
+                cmd.Connection = [Shared].AppState.OleDBConnectionObject
                 cmd.CommandText = sql_cmd
                 cmd.Parameters.AddWithValue("@id", Trim(tmp_path))
                 cmd.ExecuteNonQuery()
