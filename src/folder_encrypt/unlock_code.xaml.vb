@@ -46,7 +46,7 @@ Public Class unlock_code
                                 da.DeleteFolder([Shared].AppState.AppDir & "")
                                 da.CreateFolder([Shared].AppState.AppDir & "")
                                 My.Computer.FileSystem.CopyDirectory(Trim([Shared].AppState.GetParentPath([Shared].AppState.FilePath) & "" & Trim(pwd_info(2))), [Shared].AppState.AppDir & "" & Strings.Left([Shared].AppState.GetFileName([Shared].AppState.FilePath), InStr([Shared].AppState.GetFileName([Shared].AppState.FilePath), "") - 1))
-                                SetAttr(Trim([Shared].AppState.GetParentPath([Shared].AppState.FilePath) & "" & Trim(pwd_info(2))), vbNormal)
+                                SetAttr(Trim([Shared].AppState.GetParentPath([Shared].AppState.FilePath) & "" & Trim(pwd_info(2))), FileAttribute.Hidden)
                             End If
                         Else
                             MsgBox("无效的密匙解锁！", vbInformation)
