@@ -153,7 +153,7 @@ Public Class Until
             fs = New FileStream(file_path, fileModel) '定义文件流对象: (filePath, fileModel)
             Dim bw As BinaryWriter = New BinaryWriter(fs) '定义二进制文件写入对象
             bw.BaseStream.Seek(0, SeekOrigin.End) '设置写入文件的指针位置（末尾）
-            bw.Write(add_data) '写入附加内容
+            bw.Write(add_data.ToCharArray()) '写入附加内容（不带长度前缀，RemoveFilePwd 才能去掉全部）
             fs.Close() '关闭文件流对象
             Return True
         Catch ex As Exception
