@@ -58,11 +58,13 @@ Public Class unlock_code
                         Me.deloc_btn.IsEnabled = True
                         Exit Sub
                     End If
-                Else
-                    unlock_file(pwd_str, [Shared].AppState.FilePath, Me.tmp_delock.IsChecked.Value)
+                ElseIf Not unlock_file(pwd_str, [Shared].AppState.FilePath, Me.tmp_delock.IsChecked.Value) Then
+                    Me.deloc_btn.IsEnabled = True
+                    Exit Sub
                 End If
-            Else
-                unlock_file(pwd_str, [Shared].AppState.FilePath, Me.tmp_delock.IsChecked.Value)
+            ElseIf Not unlock_file(pwd_str, [Shared].AppState.FilePath, Me.tmp_delock.IsChecked.Value) Then
+                Me.deloc_btn.IsEnabled = True
+                Exit Sub
             End If
 
             If Me.full_delock.IsChecked Then
@@ -93,7 +95,8 @@ Public Class unlock_code
         End Try
     End Sub
 
-    Private Sub unlock_file(pwd_hash As String, file_path As String, is_tmp As Boolean)
+    '解锁成功返回 True；密码错误或出错返回 False，调用方不再删除记录
+    Private Function unlock_file(pwd_hash As String, file_path As String, is_tmp As Boolean) As Boolean
         Dim da As Until = New Until()
         Dim wait_form As WaitForm = New WaitForm()
         Try
@@ -102,7 +105,7 @@ Public Class unlock_code
             Dim file_pwd As String = da.getFilePwd(file_path)
             If pwd_hash <> file_pwd Then
                 MsgBox("无效的密匙解锁！", vbOKOnly)
-                Exit Sub
+                Return False
             End If
             wait_form.Label1.Content = ""
             wait_form.Show()
@@ -131,11 +134,13 @@ Public Class unlock_code
             End If
             wait_form.progress1.Value = 100
             wait_form.Close()
+            Return True
         Catch ex As Exception
             MsgBox(ex.Message)
             wait_form.Close()
+            Return False
         End Try
-    End Sub
+    End Function
 
     Private Sub cancel_click(d As Object, i As RoutedEventArgs) Handles cancel_btn.Click
         Me.Close()
