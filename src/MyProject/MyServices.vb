@@ -71,7 +71,11 @@ Namespace MyProject
                     ' The type is recorded before the constructor runs, which is what lets a
                     ' re-entrant request for the same window be caught above.
                     formsBeingCreated.Add(GetType(T), Nothing)
-                    result = New T()
+                    Try
+                        result = New T()
+                    Finally
+                        formsBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     result = instance
                 End If
