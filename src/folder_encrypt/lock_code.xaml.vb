@@ -97,7 +97,8 @@ Public Class lock_code
                 com.Connection = AppState.OleDBConnectionObject
                 com.CommandText = sqlStr
                 com.ExecuteNonQuery()
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
             Close()
             If Command() <> "" Then
