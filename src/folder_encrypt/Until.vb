@@ -66,8 +66,9 @@ Public Class Until
         info.WindowStyle = ProcessWindowStyle.Hidden '隐藏新打开的窗体
         '开始
         Dim ps As System.Diagnostics.Process = Process.Start(info) '启动进程
+        Dim errorTask = ps.StandardError.ReadToEndAsync() '同时读取错误信息，免得两个管道互相等待
         Dim strOutput As String = ps.StandardOutput.ReadToEnd() '读取所有信息
-        Dim strErrorput As String = ps.StandardError.ReadToEnd() '读取错误信息
+        Dim strErrorput As String = errorTask.Result '读取错误信息
         ps.WaitForExit() '进程等待
         If strOutput.Length = 0 Then '如果没有输出信息
             If strErrorput.Length = 0 Then
@@ -180,8 +181,9 @@ Public Class Until
     '获取二进制文件末尾32位的字符串(密码)
     Public Function getFilePwd(ByVal source As String) As String
         Dim result As String
+        Dim fs As FileStream = Nothing
         Try
-            Dim fs As FileStream = New FileStream(source, FileMode.Open, FileAccess.Read)
+            fs = New FileStream(source, FileMode.Open, FileAccess.Read)
             Dim br As BinaryReader = New BinaryReader(fs)
             br.BaseStream.Seek(-32, SeekOrigin.End) '倒数32位
             Dim strBottom() As Byte = br.ReadBytes(32)
@@ -189,6 +191,7 @@ Public Class Until
             br.Close()
             Return result
         Catch ex As Exception
+            If fs IsNot Nothing Then fs.Close()
             Return ""
         End Try
     End Function
