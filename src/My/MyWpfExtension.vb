@@ -1,14 +1,14 @@
-Namespace MyProject
+Namespace My
 
     <Global.Microsoft.VisualBasic.HideModuleName()>
-    Module MyServices
+    Module MyWpfExtension
 
         Private computerProvider As New Global.My.MyProject.ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Devices.Computer)
         Private userProvider As New Global.My.MyProject.ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.ApplicationServices.User)
-        Private formsProvider As New Global.My.MyProject.ThreadSafeObjectProvider(Of MyForms)
+        Private windowsProvider As New Global.My.MyProject.ThreadSafeObjectProvider(Of MyWindows)
         Private logProvider As New Global.My.MyProject.ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
 
-        Friend ReadOnly Property CurrentApp() As App
+        Friend ReadOnly Property Application() As App
             Get
                 ' This cast throws if the running Application is not an App.
                 Return CType(Global.System.Windows.Application.Current, App)
@@ -33,10 +33,10 @@ Namespace MyProject
             End Get
         End Property
 
-        Friend ReadOnly Property Forms() As MyForms
+        Friend ReadOnly Property Windows() As MyWindows
             <Global.System.Diagnostics.DebuggerHidden()>
             Get
-                Return formsProvider.GetInstance
+                Return windowsProvider.GetInstance
             End Get
         End Property
 
@@ -46,7 +46,7 @@ Namespace MyProject
         ''' </summary>
         <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")>
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)>
-        Friend NotInheritable Class MyForms
+        Friend NotInheritable Class MyWindows
 
             ''' <summary>
             ''' ThreadStatic gives each thread its own table, and an initializer would run on only
@@ -109,8 +109,8 @@ Namespace MyProject
             End Function
 
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)>
-            Friend Function GetMyFormType() As Global.System.Type
-                Return GetType(MyForms)
+            Friend Function GetMyWindowType() As Global.System.Type
+                Return GetType(MyWindows)
             End Function
 
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)>
