@@ -97,7 +97,7 @@ Public Class Until
         Return Convert.ToBase64String(stream.GetBuffer, 0, CInt(stream.Length))
     End Function
 
-    '3.解密
+    'DES解密
     Public Shared Function DecryptDes(ByVal SourceStr As String, Optional ByVal myKey As String = "K8i$m152", Optional ByVal myIV As String = "8956kopl") As String
         Dim outDes As String
         Dim provider As DESCryptoServiceProvider
@@ -126,8 +126,7 @@ Public Class Until
 
     '读文件 
     Public Function readFile(ByVal path As String, Optional ByVal encode As Boolean = False) As String
-        Dim temp As Encoding = IIf(encode = True, Encoding.Default, Encoding.Default) '编码对象
-        Dim sw As StreamReader = New StreamReader(path, temp) '流读取对象
+        Dim sw As StreamReader = New StreamReader(path, Encoding.Default) '流读取对象
         Dim readString = sw.ReadToEnd() '从流中读取所有文本，并创建一个存储该文本的字符串对象
         sw.Close() '关闭流
         Return readString
@@ -136,8 +135,7 @@ Public Class Until
     '写文件
     Public Function writeFile(ByVal path As String, ByVal content As String, Optional ByVal encode As Boolean = False, Optional ByVal model As Boolean = False) As Object
         Try
-            Dim temp = IIf(encode = True, Encoding.Default, Encoding.Default)
-            Dim sw As StreamWriter = New StreamWriter(path, model, temp) '流写入对象
+            Dim sw As StreamWriter = New StreamWriter(path, model, Encoding.Default) '流写入对象
             sw.Write(content) '向流中写入内容
             sw.Close() '关闭流
             Return True
