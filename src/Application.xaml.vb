@@ -31,7 +31,7 @@ Class App
             AppState.MainWindow = New Main_form()
             AppState.MainWindow.Show()
         ElseIf Directory.Exists(e.Args(0)) Then
-            AppState.file_path = e.Args(0)
+            AppState.FolderPath = e.Args(0)
             Call New lock_code().Show()
         Else
             AppState.FilePath = e.Args(0)

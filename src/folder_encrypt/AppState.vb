@@ -9,7 +9,7 @@ Public Module AppState
     '注册表中储存设置的程序名
     Public ReadOnly AppName As String = "folder_encrypt"
     '要加密的文件夹
-    Public file_path As String = ""
+    Public FolderPath As String = ""
     '要解密的锁文件
     Public FilePath As String = ""
     '程序所在目录（末尾不带分隔符）

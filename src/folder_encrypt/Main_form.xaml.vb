@@ -34,10 +34,10 @@ Partial Public Class Main_form
             folderDialog.ShowNewFolderButton = False
             ' 显示对话框
             folderDialog.ShowDialog()
-            ' file_path is overwritten on every click, even when the dialog is cancelled.
-            [Shared].AppState.file_path = [Shared].AppState.NormalizePath(folderDialog.SelectedPath)
+            ' FolderPath is overwritten on every click, even when the dialog is cancelled.
+            [Shared].AppState.FolderPath = [Shared].AppState.NormalizePath(folderDialog.SelectedPath)
             ' 文件夹路径不为空，继续执行逻辑
-            If [Shared].AppState.file_path <> "" Then
+            If [Shared].AppState.FolderPath <> "" Then
                 Dim lockWindow As New lock_code()
                 lockWindow.Show()
             End If

@@ -8,27 +8,25 @@ Namespace folder_encrypt
 Public Class lock_code
     Public Sub New()
         InitializeComponent()
-        Dim lis As List(Of IconItem) = New List(Of IconItem)
-        Dim temp As IconItem
+        Dim icons As List(Of IconItem) = New List(Of IconItem)
         For i As Integer = 1 To 24
-            temp = New IconItem(CStr(AppState.AppDir & StringTable.GetString(58) & i & StringTable.GetString(74)), i)
-            lis.Add(temp)
+            icons.Add(New IconItem(AppState.AppDir & StringTable.GetString(58) & i & StringTable.GetString(74), i))
         Next
-        ComboBox1.ItemsSource = lis
+        ComboBox1.ItemsSource = icons
         ComboBox1.SelectedIndex = 0
     End Sub
-    Private Sub cancel_btn_Click(ByVal d As Object, ByVal i As RoutedEventArgs) Handles cancel_btn.Click
+    Private Sub cancel_btn_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cancel_btn.Click
         Close()
         If Command() <> "" Then
             End
         End If
     End Sub
-    Private Sub lock_btn_Click(ByVal d As Object, ByVal i As RoutedEventArgs) Handles lock_btn.Click
+    Private Sub lock_btn_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles lock_btn.Click
         Dim sqlStr As String
         Dim icon_index As Integer
         Try
             lock_btn.IsEnabled = False
-            If Not Directory.Exists(AppState.file_path) Then
+            If Not Directory.Exists(AppState.FolderPath) Then
                 MsgBox(StringTable.GetString(86))
                 lock_btn.IsEnabled = True
                 Exit Sub
@@ -44,45 +42,45 @@ Public Class lock_code
                 Exit Sub
             End If
             Dim cmdStr As String
-            Dim passwordstr As String = StringTable.GetString(170)
+            Dim suffix As String = StringTable.GetString(170)
             If appdefault_icon.IsChecked = True Then
                 icon_index = 0
-                passwordstr = StringTable.GetString(170)
+                suffix = StringTable.GetString(170)
             ElseIf folder_defaulticon.IsChecked = True Then
                 icon_index = 25
-                passwordstr = StringTable.GetString(182)
+                suffix = StringTable.GetString(182)
             ElseIf custom_icon.IsChecked = True Then
                 icon_index = CInt(CallByName(ComboBox1.SelectedItem, StringTable.GetString(198), CallType.Get))
-                passwordstr = StringTable.GetString(216) & CStr(icon_index)
+                suffix = StringTable.GetString(216) & CStr(icon_index)
             End If
             Dim util As [Until] = New [Until]
             lock_btn.IsEnabled = False
             Dim password_md5 As String = util.getMd5Hash(pwd1.Password)
             password_md5 = util.getMd5Hash(password_md5)
-            If Right(AppState.file_path, 1) = StringTable.GetString(228) Then
-                AppState.file_path = Strings.Left(AppState.file_path, Len(AppState.file_path) - 1)
+            If Right(AppState.FolderPath, 1) = StringTable.GetString(228) Then
+                AppState.FolderPath = Strings.Left(AppState.FolderPath, Len(AppState.FolderPath) - 1)
             End If
-            Dim flolderName As String = AppState.NormalizePath(AppState.file_path)
+            Dim fullPath As String = AppState.NormalizePath(AppState.FolderPath)
             If simple_radio.IsChecked = True Then
-                Dim kk As String = Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & StringTable.GetString(234)
-                Dim newfloder As String = AppState.GetParentPath(flolderName) & StringTable.GetString(228) & kk
-                Rename(flolderName, newfloder)
-                SetAttr(AppState.GetParentPath(flolderName) & StringTable.GetString(228) & kk, FileAttribute.Hidden)
-                util.writeFile(AppState.file_path & passwordstr, StringTable.GetString(316) & password_md5 & StringTable.GetString(342) & kk, False, False)
+                Dim hiddenName As String = Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & StringTable.GetString(234)
+                Dim hiddenPath As String = AppState.GetParentPath(fullPath) & StringTable.GetString(228) & hiddenName
+                Rename(fullPath, hiddenPath)
+                SetAttr(AppState.GetParentPath(fullPath) & StringTable.GetString(228) & hiddenName, FileAttribute.Hidden)
+                util.writeFile(AppState.FolderPath & suffix, StringTable.GetString(316) & password_md5 & StringTable.GetString(342) & hiddenName, False, False)
             Else
                 Me.Visibility = Visibility.Visible
                 Dim wait As New WaitForm
                 wait.Label1.Content = StringTable.GetString(348)
                 wait.Show()
-                Dim txt_location As String = AppState.NormalizePath(AppState.GetParentPath(AppState.file_path)) & StringTable.GetString(404)
-                cmdStr = CStr(AppState.AppDir & StringTable.GetString(420) & txt_location & StringTable.GetString(438) & pwd1.Password & StringTable.GetString(450) & flolderName & StringTable.GetString(458))
+                Dim archivePath As String = AppState.NormalizePath(AppState.GetParentPath(AppState.FolderPath)) & StringTable.GetString(404)
+                cmdStr = AppState.AppDir & StringTable.GetString(420) & archivePath & StringTable.GetString(438) & pwd1.Password & StringTable.GetString(450) & fullPath & StringTable.GetString(458)
                 util.runCmd(cmdStr)
                 wait.progress1.Value = 60
-                If My.Computer.FileSystem.FileExists(txt_location) Then
-                    util.WriteBinaryFile(txt_location, password_md5, False)
+                If My.Computer.FileSystem.FileExists(archivePath) Then
+                    util.WriteBinaryFile(archivePath, password_md5, False)
                     wait.progress1.Value = 80
-                    Rename(txt_location, AppState.file_path & passwordstr)
-                    util.runCmd(StringTable.GetString(466) & flolderName)
+                    Rename(archivePath, AppState.FolderPath & suffix)
+                    util.runCmd(StringTable.GetString(466) & fullPath)
                     wait.progress1.Value = 100
                     wait.Close()
                 Else
@@ -92,7 +90,7 @@ Public Class lock_code
             End If
             Try
                 Dim todate As String = Format(Date.Now, StringTable.GetString(534))
-                sqlStr = StringTable.GetString(576) & AppState.GetFileName(AppState.file_path) & StringTable.GetString(706) & Trim(AppState.file_path) & StringTable.GetString(706) & CStr(icon_index) & StringTable.GetString(706) & todate & StringTable.GetString(716)
+                sqlStr = StringTable.GetString(576) & AppState.GetFileName(AppState.FolderPath) & StringTable.GetString(706) & Trim(AppState.FolderPath) & StringTable.GetString(706) & CStr(icon_index) & StringTable.GetString(706) & todate & StringTable.GetString(716)
                 Dim com As New OleDb.OleDbCommand
                 com.Connection = AppState.OleDBConnectionObject
                 com.CommandText = sqlStr
@@ -114,12 +112,12 @@ Public Class lock_code
         End Try
     End Sub
 
-    Private Sub lock_code_Loaded(ByVal d As Object, ByVal i As RoutedEventArgs) Handles Me.Loaded
-        If AppState.file_path = "" Then
+    Private Sub lock_code_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+        If AppState.FolderPath = "" Then
             Close()
             End
         End If
-        Title = StringTable.GetString(744) & AppState.file_path
+        Title = StringTable.GetString(744) & AppState.FolderPath
     End Sub
 End Class
 End Namespace
