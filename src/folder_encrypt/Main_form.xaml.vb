@@ -11,10 +11,10 @@ Partial Public Class Main_form
     Inherits Window
     Private Sub Main_form_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         '读取注册表文件储存的项目地址
-        Dim SelectedMems As String = Trim(GetSetting([Shared].AppState.AppName, "Setting", "Key", ""))
+        Dim savedKey As String = Trim(GetSetting([Shared].AppState.AppName, "Setting", "Key", ""))
         ' In VB an empty string equals Nothing, so a missing or blank setting shows the register
         ' prompt.
-        If SelectedMems = Nothing Then
+        If savedKey = Nothing Then
             Me.Title = "请先注册目标文件夹"
         Else
             Me.Title = "文件夹加密锁"

@@ -13,7 +13,7 @@ Public Class unlock_code
         InitializeComponent()
     End Sub
 
-    Private Sub deloc_click(d As Object, i As RoutedEventArgs) Handles deloc_btn.Click
+    Private Sub deloc_click(sender As Object, e As RoutedEventArgs) Handles deloc_btn.Click
         Try
             Me.deloc_btn.IsEnabled = False
             Dim da As Until = New Until()
@@ -29,9 +29,9 @@ Public Class unlock_code
             pwd_str = da.getMd5Hash(pwd_str)
 
             If (New FileInfo([Shared].AppState.FilePath)).Length < (5 * 1024) Then
-                Dim attr_cmd As String = da.readFile([Shared].AppState.FilePath, False)
-                If InStr(attr_cmd, "") > 0 Then
-                    Dim pwd_info() As String = Split(attr_cmd, "\")
+                Dim lock_text As String = da.readFile([Shared].AppState.FilePath, False)
+                If InStr(lock_text, "") > 0 Then
+                    Dim pwd_info() As String = Split(lock_text, "\")
                     If UBound(pwd_info) = 2 Then
                         If Trim(pwd_info(1)) = Trim(pwd_str) Then
                             '移除只读隐藏属性
@@ -142,7 +142,7 @@ Public Class unlock_code
         End Try
     End Function
 
-    Private Sub cancel_click(d As Object, i As RoutedEventArgs) Handles cancel_btn.Click
+    Private Sub cancel_click(sender As Object, e As RoutedEventArgs) Handles cancel_btn.Click
         Me.Close()
         If Command() <> "" Then
             End
