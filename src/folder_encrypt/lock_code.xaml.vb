@@ -65,7 +65,7 @@ Public Class lock_code
                 Dim hiddenName As String = Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & StringTable.GetString(234)
                 Dim hiddenPath As String = AppState.GetParentPath(fullPath) & StringTable.GetString(228) & hiddenName
                 Rename(fullPath, hiddenPath)
-                SetAttr(AppState.GetParentPath(fullPath) & StringTable.GetString(228) & hiddenName, FileAttribute.Hidden)
+                SetAttr(hiddenPath, FileAttribute.Hidden)
                 util.writeFile(AppState.FolderPath & suffix, StringTable.GetString(316) & password_md5 & StringTable.GetString(342) & hiddenName, False, False)
             Else
                 Me.Visibility = Visibility.Visible
